@@ -36,4 +36,24 @@ Public Class ExampleSiteTests
         Assert.Equal("备注", ds.Tables("T").Rows(0)("Note"))
         Assert.Equal(2, ds.Tables("T").Rows.Count)
     End Sub
+
+    Private Shared Function Login(ByVal cookname As String, ByVal qx As String, ByVal userbh As String) As String
+        Using client As New WebClient
+            client.Headers.Add("Cookie", "cookname=" & cookname)
+            Return client.DownloadString(Site & "job=login&qx=" & qx & "&userbh=" & userbh)
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub CheckPermissionGivesTheUsersFeatureCode()
+        Assert.Equal("TZM001 *report*edit*", Login("zhangsan", "report", "u001"))
+        Assert.Equal("TZM002 *all*", Login("lisi", "anything", "u002"))
+    End Sub
+
+    <Fact>
+    Public Sub CheckPermissionTransfersRefusedUsersToErrSfyz()
+        Assert.Contains("err_sfyz", Login("zhangsan", "admin", "u001"))
+        Assert.Contains("err_sfyz", Login("wangwu", "report", "u003"))
+        Assert.Contains("err_sfyz", Login("", "report", "u001"))
+    End Sub
 End Class
