@@ -13,7 +13,7 @@ Public Class check_sql_attack
         blnFlag = False
         Dim iCount As Integer = 0
         For iCount = 0 To UBound(arrFilter)
-            If InStr(UCase(_sqlstr), UCase(arrFilter(iCount))) > 0 Then
+            If Regex.IsMatch(_sqlstr, "(?<![A-Z](?=[A-Z]))" & Regex.Escape(arrFilter(iCount)), RegexOptions.IgnoreCase) Then
                 blnFlag = True
                 Exit For
             End If

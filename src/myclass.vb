@@ -145,8 +145,8 @@ Public Class LoginVerifier
         sfyz_select.CommandText = "SELECT id, userbh, name, mm, ip, tzm,cookname, quanxian, cooktimeout FROM ky_user WHERE (cookname = ?) and ((ip like ? ) and (quanxian like ? or quanxian like '%*all*%') and (userbh = ?)) "
         sfyz_select.Connection = sfyz_conn
         sfyz_select.Parameters.Add(New OleDbParameter("cookname", OleDbType.Char, 30, "cookname"))
-        sfyz_select.Parameters.Add(New OleDbParameter("ip", OleDbType.Char, 15, "ip"))
-        sfyz_select.Parameters.Add(New OleDbParameter("quanxian", OleDbType.Char, 10, "quanxian"))
+        sfyz_select.Parameters.Add(New OleDbParameter("ip", OleDbType.Char, 17, "ip"))
+        sfyz_select.Parameters.Add(New OleDbParameter("quanxian", OleDbType.Char, 255, "quanxian"))
         sfyz_select.Parameters.Add(New OleDbParameter("userbh", OleDbType.Char, 10, "userbh"))
         _cookname = _cookname.ToString.Trim
         _ip = _ip.ToString.Trim
@@ -167,6 +167,7 @@ Public Class LoginVerifier
             _featureCode = sfyz_read("tzm")
             _permission = sfyz_read("quanxian")
         Else
+            sfyz_conn.Close()
             Server.Transfer("err_sfyz.htm")
         End If
         sfyz_conn.Close()

@@ -23,10 +23,12 @@ Namespace Global.System.Data.OleDb
 
     Public Class OleDbParameter
         Public ReadOnly ParameterName As String
+        Public ReadOnly Size As Integer
         Public Property Value As Object
 
         Public Sub New(ByVal name As String, ByVal type As OleDbType, ByVal size As Integer, ByVal sourceColumn As String)
             ParameterName = name
+            Me.Size = size
         End Sub
     End Class
 
@@ -46,7 +48,7 @@ Namespace Global.System.Data.OleDb
         Public Function ExecuteReader() As OleDbDataReader
             Dim command As New OdbcCommand(CommandText, Connection.Odbc)
             For Each parameter As OleDbParameter In Parameters
-                command.Parameters.AddWithValue(parameter.ParameterName, parameter.Value)
+                command.Parameters.Add(parameter.ParameterName, OdbcType.VarChar, parameter.Size).Value = parameter.Value
             Next
             Return New OleDbDataReader(command.ExecuteReader())
         End Function

@@ -46,13 +46,20 @@ Public Class ExampleSiteTests
 
     <Fact>
     Public Sub CheckPermissionGivesTheUsersFeatureCode()
-        Assert.Equal("TZM001 *report*edit*", Login("zhangsan", "report", "u001"))
+        Assert.Equal("TZM001 *report*statistics*", Login("zhangsan", "report", "u001"))
+        Assert.Equal("TZM001 *report*statistics*", Login("zhangsan", "statistics", "u001"))
         Assert.Equal("TZM002 *all*", Login("lisi", "anything", "u002"))
     End Sub
 
     <Fact>
-    Public Sub CheckPermissionTransfersRefusedUsersToErrSfyz()
-        Assert.Contains("err_sfyz", Login("zhangsan", "admin", "u001"))
+    Public Sub CheckPermissionTransfersRefusedUsersToErrSfyzAndClosesItsConnection()
+        Using kygl As New Odbc.OdbcConnection("Driver={PostgreSQL Unicode};Server=127.0.0.1;Database=kygl;Uid=kygl;Pwd=kyglpass")
+            kygl.Open()
+            Dim count As New Odbc.OdbcCommand("SELECT count(*) FROM pg_stat_activity WHERE datname = 'kygl'", kygl)
+            Dim before As Object = count.ExecuteScalar()
+            Assert.Contains("err_sfyz", Login("zhangsan", "admin", "u001"))
+            Assert.Equal(before, count.ExecuteScalar())
+        End Using
         Assert.Contains("err_sfyz", Login("wangwu", "report", "u003"))
         Assert.Contains("err_sfyz", Login("", "report", "u001"))
     End Sub

@@ -8,6 +8,7 @@ Public Class FilterTests
         Assert.True(filter.myFilter("' OR '1'='1"))
         Assert.True(filter.myFilter("UNION select"))
         Assert.False(filter.myFilter("Li Wei"))
+        Assert.False(filter.myFilter("a word for Gordon"))
         Assert.False(filter.myFilter(""))
     End Sub
 End Class
