@@ -20,9 +20,9 @@ Public Class tabletoexcel
 
         If typeid = "1" Then
             For intLoop = 0 To icolumn - 2
-                strresp = strresp & dt.Columns(intLoop).Caption.ToString.Trim & Chr(9)
+                strresp = strresp & dt.Columns(intLoop).Caption.ToString.Trim & vbTab
             Next
-            strresp = strresp & dt.Columns(icolumn - 1).Caption.ToString & Chr(10)
+            strresp = strresp & dt.Columns(icolumn - 1).Caption.ToString & vbLf
             pgResp.Write(strresp)
             Dim i As Integer
             Dim j As Integer
@@ -33,14 +33,14 @@ Public Class tabletoexcel
                     Else
                         strvalue = dt.Rows(i).Item(j)
                     End If
-                    strresprow = strresprow & strvalue.Trim & Chr(9)
+                    strresprow = strresprow & strvalue.Trim & vbTab
                 Next
                 If IsDBNull(dt.Rows(i).Item(icolumn - 1)) Then
                     strvalue = ""
                 Else
                     strvalue = dt.Rows(i).Item(icolumn - 1)
                 End If
-                strresprow = strresprow & strvalue.Trim & Chr(10)
+                strresprow = strresprow & strvalue.Trim & vbLf
                 pgResp.Write(strresprow)
                 strresprow = ""
             Next
