@@ -20,9 +20,9 @@ Public Class tabletoexcel
 
         If typeid = "1" Then
             For intLoop = 0 To icolumn - 2
-                strresp = strresp & dt.Columns(intLoop).Caption.ToString.Trim & vbTab
+                strresp = strresp & dt.Columns(intLoop).Caption.Trim & vbTab
             Next
-            strresp = strresp & dt.Columns(icolumn - 1).Caption.ToString & vbLf
+            strresp = strresp & dt.Columns(icolumn - 1).Caption & vbLf
             pgResp.Write(strresp)
             Dim i As Integer
             Dim j As Integer
@@ -148,10 +148,10 @@ Public Class LoginVerifier
         sfyz_select.Parameters.Add(New OleDbParameter("ip", OleDbType.Char, 17, "ip"))
         sfyz_select.Parameters.Add(New OleDbParameter("quanxian", OleDbType.Char, 255, "quanxian"))
         sfyz_select.Parameters.Add(New OleDbParameter("userbh", OleDbType.Char, 10, "userbh"))
-        _cookname = _cookname.ToString.Trim
-        _ip = _ip.ToString.Trim
-        _qx = _qx.ToString.Trim
-        _userbh = _userbh.ToString.Trim
+        _cookname = _cookname.Trim
+        _ip = _ip.Trim
+        _qx = _qx.Trim
+        _userbh = _userbh.Trim
         If _cookname.Length = 0 OrElse _ip.Length = 0 Then
             Server.Transfer("err_sfyz.htm")
             Return
@@ -159,7 +159,7 @@ Public Class LoginVerifier
         sfyz_select.Parameters("cookname").Value = _cookname
         sfyz_select.Parameters("ip").Value = "%" & EscapeLikeValue(_ip) & "%"
         sfyz_select.Parameters("quanxian").Value = "%*" & _qx & "*%"
-        sfyz_select.Parameters("userbh").Value = _userbh.Trim
+        sfyz_select.Parameters("userbh").Value = _userbh
         sfyz_conn.Open()
         sfyz_read = sfyz_select.ExecuteReader()
         If sfyz_read.HasRows() Then
