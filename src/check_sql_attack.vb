@@ -11,7 +11,7 @@ Public Class check_sql_attack
         strFilter = "exec,xp_,sp_,declare,cmd,Union,//,..,or,',--,and,insert,select,delete,update,count,*,%,chrmid,master,trun,catech,declare,$,ox,;,href"
         arrFilter = Split(strFilter, ",")
         blnFlag = False
-        Dim iCount As Integer = 0
+        Dim iCount As Integer
         For iCount = 0 To UBound(arrFilter)
             If Regex.IsMatch(_sqlstr, "(?<![A-Z](?=[A-Z]))" & Regex.Escape(arrFilter(iCount)), RegexOptions.IgnoreCase) Then
                 blnFlag = True

@@ -13,7 +13,6 @@ Public Class tabletoexcel
         Dim strresp As String = ""
         Dim strresprow As String = ""
         Dim strvalue As String
-        intLoop = 0
         Dim dt As DataTable = ds.Tables(tb)
         Dim icolumn As Integer = dt.Columns.Count
         Dim irow As Integer = dt.Rows.Count
